@@ -72,7 +72,7 @@ Public Class main
         client = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
         server = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
 
-        server_ip = New IPEndPoint(IPAddress.Broadcast, SocketNO)
+        server_ip = New IPEndPoint(IPAddress.Parse(ConfigurationManager.AppSettings("broadcast_ip")), SocketNO)
         client_ip = New IPEndPoint(IPAddress.Any, 0)
         receive_ip = New IPEndPoint(0, SocketNO)
 
@@ -113,7 +113,7 @@ Public Class main
         str = "Belnonix_Scan"
         bytes_s = Encoding.ASCII.GetBytes(str)
 
-        server_ip = New IPEndPoint(IPAddress.Broadcast, SocketNO)
+        server_ip = New IPEndPoint(IPAddress.Parse(ConfigurationManager.AppSettings("broadcast_ip")), SocketNO)
         ' Three sends, spaced 100 ms and 200 ms apart, give UDP, which has no delivery guarantee,
         ' more chances to reach every adapter. Duplicate answers are filtered in OnReceive.
         server.SendTo(bytes_s, server_ip)
