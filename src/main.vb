@@ -184,10 +184,10 @@ Public Class main
             ' Val("&H" + Hex(b)) yields the byte value itself; for example 0x0C gives 12.
             msg_axis = Val("&H" + Hex(bytes_c(17)).ToString)
 
-            ' Bytes 19 to 22 are read most significant first, as hex digits. For example 00 07 A1
-            ' 20 gives "07A120" = 500000, shown as "500k", the same label format as the bit-rate
-            ' combo items.
-            msg_can_baud = (Val("&H" + Hex(bytes_c(19)).ToString + Hex(bytes_c(20)).ToString + Hex(bytes_c(21)).ToString + Hex(bytes_c(22)).ToString) / 1000).ToString + "k"
+            ' Bytes 19 to 22 are read most significant first, two hex digits each. For example 00
+            ' 07 A1 20 gives "0007A120" = 500000, shown as "500k", the same label format as the
+            ' bit-rate combo items.
+            msg_can_baud = (Val("&H" + Hex(bytes_c(19)).ToString.PadLeft(2, "0"c) + Hex(bytes_c(20)).ToString.PadLeft(2, "0"c) + Hex(bytes_c(21)).ToString.PadLeft(2, "0"c) + Hex(bytes_c(22)).ToString.PadLeft(2, "0"c)) / 1000).ToString + "k"
 
             msg_ip = Val("&H" + Hex(bytes_c(23)).ToString).ToString + "." + Val("&H" + Hex(bytes_c(24)).ToString).ToString + "." + Val("&H" + Hex(bytes_c(25)).ToString).ToString + "." + Val("&H" + Hex(bytes_c(26)).ToString).ToString
             msg_subnet = Val("&H" + Hex(bytes_c(27)).ToString).ToString + "." + Val("&H" + Hex(bytes_c(28)).ToString).ToString + "." + Val("&H" + Hex(bytes_c(29)).ToString).ToString + "." + Val("&H" + Hex(bytes_c(30)).ToString).ToString
