@@ -826,9 +826,10 @@ Public Class main
     End Sub
     Private Sub progress_firmware_start()
 
-        If Me.progress_firmware.InvokeRequired Then
+        ' The hidden progress bar has no handle yet to tell its thread by, so the form is asked.
+        If Me.InvokeRequired Then
             Dim d As New dlgprogress_firmware_start(AddressOf progress_firmware_start)
-            progress_firmware.Invoke(d)
+            Me.Invoke(d)
         Else
             progress_firmware.Visible = True
             progress_firmware.Minimum = 0
