@@ -30,11 +30,23 @@ Public Class MainTests
         Return form.ip_list.Items.Cast(Of String)().OrderBy(Function(row) row).ToArray()
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    ' One stand-in adapter at 127.0.0.2, scanned and selected.
+    Private Sub SelectOneAdapter()
+        adapters = StartAdapters("127.0.0.2")
+        Show(New main())
+        Scan(1)
+        form.ip_list.SelectedIndex = 0
+    End Sub
+
+    Private Sub StopAdapters()
         If adapters IsNot Nothing AndAlso Not adapters.HasExited Then
             adapters.Kill()
             adapters.WaitForExit()
         End If
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StopAdapters()
         If form IsNot Nothing Then form.Dispose()
     End Sub
 
@@ -113,10 +125,7 @@ Public Class MainTests
 
     <Fact>
     Public Sub UpdateSetup_SendsEverySetting_AndTheRowComesBackWithThem()
-        adapters = StartAdapters("127.0.0.2")
-        Show(New main())
-        Scan(1)
-        form.ip_list.SelectedIndex = 0
+        SelectOneAdapter()
         form.ip_text.Text = "127.0.0.7"
         form.mask_text.Text = "255.255.0.0"
         form.axis_text.Text = "42"
@@ -131,12 +140,8 @@ Public Class MainTests
 
     <Fact>
     Public Sub UpdateSetup_AdapterThatDoesNotAnswer_StopsAfterConnecting()
-        adapters = StartAdapters("127.0.0.2")
-        Show(New main())
-        Scan(1)
-        form.ip_list.SelectedIndex = 0
-        adapters.Kill()
-        adapters.WaitForExit()
+        SelectOneAdapter()
+        StopAdapters()
         form.update_button.PerformClick()
 
         Assert.Contains("Could NOT connect to adapter with IP address 127.0.0.2", form.log.Text)
