@@ -809,7 +809,7 @@ Public Class main
     ' this sub must be run from a seperate thread
     Private Sub ReadStdOut()
 
-        While FirmwareProcess.StandardOutput.Peek() > -1
+        While Not FirmwareProcess.StandardOutput.EndOfStream
 
             Dim text As String = FirmwareProcess.StandardOutput.ReadLine
 

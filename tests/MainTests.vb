@@ -161,6 +161,7 @@ Public Class MainTests
 
     <Fact>
     Public Sub UpdateFirmware_RunsEflash_LogsItsLines_AndEnablesTheButtonsWhenItEnds()
+        ' eflash pauses after each progress line, as a flasher does: every line must still be read.
         Dim firmware As String = Path.GetTempFileName()
         File.WriteAllBytes(firmware, New Byte(999) {})
         Dim info As New ProcessStartInfo(Path.Combine(Folder, "EthernetConfigurator.Tests.exe"), """" + firmware + """")
