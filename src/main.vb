@@ -756,10 +756,9 @@ Public Class main
                 tmp2 = ip_list.SelectedItem
                 tmp3 = tmp2.Split(" "c)
 
-                ' Passes the IP and the MAC (token 8 of the row), plus only the file name after
-                ' the last backslash, quoted for spaces. The flasher runs with the program folder
-                ' as its working directory.
-                Arguments = "-i " + tmp3(0) + " -m " + tmp3(8) + " """ + bin_file + """"
+                ' Passes the IP and the MAC (token 8 of the row), plus the file's full path, quoted
+                ' for spaces, as the flasher runs with the program folder as its working directory.
+                Arguments = "-i " + tmp3(0) + " -m " + tmp3(8) + " """ + bin_folder + """"
 
                 ' Firmware_UPDATE waits for the flasher to exit, so it runs on its own thread to
                 ' keep the form responsive.
