@@ -784,7 +784,7 @@ Public Class main
         FirmwareProcess.StartInfo.UseShellExecute = False
         FirmwareProcess.StartInfo.CreateNoWindow = True
         FirmwareProcess.StartInfo.RedirectStandardOutput = True
-        FirmwareProcess.StartInfo.RedirectStandardError = True
+        FirmwareProcess.StartInfo.RedirectStandardError = False
         FirmwareProcess.StartInfo.WorkingDirectory = Application.StartupPath
         FirmwareProcess.Start()
 
