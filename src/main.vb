@@ -195,8 +195,8 @@ Public Class main
             ' IF 37 OK => MAC ADDRESS
             msg_mac_addr = str_not_available
             ' The reply grows by stages: 31 bytes carry axis, bit rate, IP and mask (bytes 17 to
-            ' 30), 37 bytes add the MAC in bytes 31 to 36, and 38 bytes add the DHCP flag in byte
-            ' 37.
+            ' 30), 37 bytes add the MAC in bytes 31 to 36, 38 bytes add the DHCP flag in byte 37,
+            ' and 42 bytes add the firmware version in bytes 38 to 41.
             If received_len >= 37 Then
                 msg_mac_addr = Hex(bytes_c(31)).ToString.PadLeft(2, "0"c) + "-" + Hex(bytes_c(32)).ToString.PadLeft(2, "0"c) + "-" + Hex(bytes_c(33)).ToString.PadLeft(2, "0"c) + "-" + Hex(bytes_c(34)).ToString.PadLeft(2, "0"c) + "-" + Hex(bytes_c(35)).ToString.PadLeft(2, "0"c) + "-" + Hex(bytes_c(36)).ToString.PadLeft(2, "0"c)
             End If
@@ -214,7 +214,7 @@ Public Class main
 
             ' FW ver
             msg_fw_ver = str_not_available
-            If received_len >= 39 Then
+            If received_len >= 42 Then
                 msg_fw_ver = "F" + Chr(bytes_c(38)) + Chr(bytes_c(39)) + Chr(bytes_c(40)) + Chr(bytes_c(41))
             End If
 
