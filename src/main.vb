@@ -272,16 +272,15 @@ Public Class main
 
         If ip_list.SelectedIndex >= 0 Then
             tmp2 = ip_list.SelectedItem
-            ' Token positions follow the row built in OnReceive, split on single spaces: 0 is the
-            ' IP, 2 the mask, 4 the axis, 6 the bit rate, 8 the MAC, and 10 and 11 the two-word
-            ' DHCP status. The " | " separators take the odd slots.
-            tmp3 = tmp2.Split(" "c)
+            ' Field positions follow the row built in OnReceive, split on its " | " separators: 0
+            ' is the IP, 1 the mask, 2 the axis, 3 the bit rate, 4 the MAC and 5 the DHCP status.
+            tmp3 = tmp2.Split(New String() {" | "}, StringSplitOptions.None)
             select_text.Text = tmp3(0)
             ip_text.Text = tmp3(0)
-            mask_text.Text = tmp3(2)
-            axis_text.Text = tmp3(4)
-            baud_text.Text = tmp3(6)
-            tmp2 = tmp3(10) + " " + tmp3(11)
+            mask_text.Text = tmp3(1)
+            axis_text.Text = tmp3(2)
+            baud_text.Text = tmp3(3)
+            tmp2 = tmp3(5)
 
 
             If String.Compare(tmp2, str_not_available) <> 0 Then
