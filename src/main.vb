@@ -732,8 +732,7 @@ Public Class main
     End Function
 
     Private Sub but_update_firmware_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles but_update_firmware.Click
-        Dim bin_folder, bin_file As String
-        Dim tmp() As String
+        Dim bin_folder As String
 
 
         ' Make sure a row is selected ...
@@ -749,8 +748,6 @@ Public Class main
 
             If openFileDialog1.ShowDialog() = DialogResult.OK Then
                 bin_folder = openFileDialog1.FileName
-                tmp = bin_folder.Split("\"c)
-                bin_file = tmp(tmp.Length - 1)
 
                 tmp2 = ip_list.SelectedItem
                 tmp3 = tmp2.Split(" "c)
