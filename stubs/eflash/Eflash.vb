@@ -28,8 +28,6 @@ Module Eflash
         Catch ex As Exception
             output.WriteLine("Flashing failed: " & ex.Message)
             Return 1
-        Finally
-            output.Flush()
         End Try
     End Function
 
