@@ -20,7 +20,7 @@ Public Class main
     Private adapters_found As Integer
 
     Private Delegate Sub dlgUpdateStatus()
-    Private Delegate Sub dlgUpdateLog(ByVal text3 As String)
+    Private Delegate Sub dlgUpdateLog(ByVal text As String)
     Private Delegate Sub dlgadd_to_ip_list(ByVal text As String)
     Private Delegate Sub dlgprogress_firmware_set(ByVal val As Double)
     Private Delegate Sub dlgprogress_firmware_start()
@@ -98,13 +98,13 @@ Public Class main
     ''' OnReceive and the firmware threads call these helpers. Each one calls itself again through
     ''' Invoke, which runs it on the UI thread and blocks the caller until it is done.
     ''' </summary>
-    Private Sub UpdateLog(ByVal text3 As String)
+    Private Sub UpdateLog(ByVal text As String)
         Dim time As DateTime = Now()
         If Me.log.InvokeRequired Then
             Dim d As New dlgUpdateLog(AddressOf UpdateLog)
-            log.Invoke(d, text3)
+            log.Invoke(d, text)
         Else
-            log.AppendText("[ " + time.ToString + " ] " + text3 + vbNewLine)
+            log.AppendText("[ " + time.ToString + " ] " + text + vbNewLine)
             log.ScrollToCaret()
         End If
     End Sub
@@ -155,13 +155,13 @@ Public Class main
     End Sub
 
 
-    Private Sub add_to_ip_list(ByVal text2 As String)
+    Private Sub add_to_ip_list(ByVal text As String)
 
         If Me.ip_list.InvokeRequired Then
             Dim d As New dlgadd_to_ip_list(AddressOf add_to_ip_list)
-            ip_list.Invoke(d, text2)
+            ip_list.Invoke(d, text)
         Else
-            ip_list.Items.Add(text2)
+            ip_list.Items.Add(text)
         End If
 
     End Sub
