@@ -315,7 +315,7 @@ Public Class main
     End Sub
 
     Private Sub update_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles update_button.Click
-        Dim tmp, tmp5 As Array
+        Dim ip_octets, mask_octets As Array
         Dim axis As Integer
         Dim ep, ep2 As IPEndPoint
         Dim server_temp As Socket
@@ -440,15 +440,15 @@ Public Class main
                 Do
 
                     UpdateLog("Sending IP Address to" + ip_text.Text)
-                    tmp = ip_text.Text.Split("."c)
+                    ip_octets = ip_text.Text.Split("."c)
 
                     'key
                     bytes_s(0) = &HB
                     'ip 1-2-3-4
-                    bytes_s(1) = tmp(0)
-                    bytes_s(2) = tmp(1)
-                    bytes_s(3) = tmp(2)
-                    bytes_s(4) = tmp(3)
+                    bytes_s(1) = ip_octets(0)
+                    bytes_s(2) = ip_octets(1)
+                    bytes_s(3) = ip_octets(2)
+                    bytes_s(4) = ip_octets(3)
 
                     bytes_c(0) = 0
                     Try
@@ -486,15 +486,15 @@ Public Class main
                 Do
 
                     UpdateLog("Sending SubNet Mask to " + ip_text.Text)
-                    tmp5 = mask_text.Text.Split("."c)
+                    mask_octets = mask_text.Text.Split("."c)
 
                     'key
                     bytes_s(0) = &HD
                     'mask 1-2-3-4
-                    bytes_s(1) = tmp5(0)
-                    bytes_s(2) = tmp5(1)
-                    bytes_s(3) = tmp5(2)
-                    bytes_s(4) = tmp5(3)
+                    bytes_s(1) = mask_octets(0)
+                    bytes_s(2) = mask_octets(1)
+                    bytes_s(3) = mask_octets(2)
+                    bytes_s(4) = mask_octets(3)
 
                     bytes_c(0) = 0
                     Try
