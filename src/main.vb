@@ -59,7 +59,7 @@ Public Class main
     Private i As Integer
     Private tmp2 As String
     Private tmp3 As Array
-    Private last_replay As Byte
+    Private last_reply As Byte
     Private Arguments As String
     Private FirmwareProcess As New Process()
 
@@ -254,7 +254,7 @@ Public Class main
             ' ELSE OF GOOD SIZE => wrong msg
         Else
             ' Replies under 31 bytes are not listed; only their first byte is kept.
-            last_replay = bytes_c(0)
+            last_reply = bytes_c(0)
         End If
 
         ' WILL GO BACK TO WAITING FOR MSG
