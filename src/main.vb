@@ -317,7 +317,7 @@ Public Class main
     Private Sub update_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles update_button.Click
         Dim ip_octets, mask_octets As Array
         Dim axis As Integer
-        Dim ep, ep2 As IPEndPoint
+        Dim ep As IPEndPoint
         Dim server_temp As Socket
         Dim receive_retry As Integer
         Dim ip_index As Integer
@@ -390,7 +390,6 @@ Public Class main
             receive_retry = 3
             server_temp.ReceiveTimeout = 350
             ep = New IPEndPoint(IPAddress.Parse(select_text.Text), SocketNO)
-            ep2 = New IPEndPoint(IPAddress.Parse(select_text.Text), 0)
 
 
             If found = 1 Then
@@ -476,7 +475,6 @@ Public Class main
             ' From here on the adapter is addressed at the IP just sent, not at the one it was
             ' selected by.
             ep = New IPEndPoint(IPAddress.Parse(ip_text.Text), SocketNO)
-            ep2 = New IPEndPoint(IPAddress.Parse(ip_text.Text), 0)
 
             'NETMASK SETTING
             If found = 1 Then
