@@ -768,13 +768,12 @@ Public Class main
     End Sub
 
     Private Sub Firmware_UPDATE()
-        Dim filename, process_arguments As String
+        Dim filename As String
         Dim mythread As Threading.Thread
 
         filename = Application.StartupPath + "/" + "eflash.exe"
-        process_arguments = Arguments
         FirmwareProcess.StartInfo.FileName = filename
-        FirmwareProcess.StartInfo.Arguments = process_arguments
+        FirmwareProcess.StartInfo.Arguments = Arguments
         FirmwareProcess.StartInfo.UseShellExecute = False
         FirmwareProcess.StartInfo.CreateNoWindow = True
         FirmwareProcess.StartInfo.RedirectStandardOutput = True
