@@ -247,8 +247,7 @@ Public Class main
                 End If
 
             Else
-                tmp2 = "Received a message from wrong IP.IP from IP header : " + str + "IP from Adapter config : " + msg_ip
-                UpdateLog(tmp2)
+                UpdateLog("Received a message from wrong IP.IP from IP header : " + str + "IP from Adapter config : " + msg_ip)
             End If
 
             ' ELSE OF GOOD SIZE => wrong msg
