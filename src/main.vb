@@ -729,7 +729,7 @@ Public Class main
     End Function
 
     Private Sub but_update_firmware_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles but_update_firmware.Click
-        Dim bin_folder As String
+        Dim bin_file As String
 
 
         ' Make sure a row is selected ...
@@ -744,14 +744,14 @@ Public Class main
             openFileDialog1.Multiselect = False
 
             If openFileDialog1.ShowDialog() = DialogResult.OK Then
-                bin_folder = openFileDialog1.FileName
+                bin_file = openFileDialog1.FileName
 
                 tmp2 = ip_list.SelectedItem
                 tmp3 = tmp2.Split(" "c)
 
                 ' Passes the IP and the MAC (token 8 of the row), plus the file's full path, quoted
                 ' for spaces, as the flasher runs with the program folder as its working directory.
-                Arguments = "-i " + tmp3(0) + " -m " + tmp3(8) + " """ + bin_folder + """"
+                Arguments = "-i " + tmp3(0) + " -m " + tmp3(8) + " """ + bin_file + """"
 
                 ' Firmware_UPDATE waits for the flasher to exit, so it runs on its own thread to
                 ' keep the form responsive.
