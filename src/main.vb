@@ -57,8 +57,8 @@ Public Class main
     Private msg_fw_ver As String
     Private found As Integer
     Private i As Integer
-    Private tmp2 As String
-    Private tmp3 As Array
+    Private row As String
+    Private row_fields As Array
     Private last_reply As Byte
     Private Arguments As String
     Private FirmwareProcess As New Process()
@@ -229,9 +229,9 @@ Public Class main
                 ' Each scan sends three broadcasts, so an adapter can answer up to three times.
                 ' Rows are matched on their first token, the IP, and a repeat is dropped.
                 For i = 0 To ip_list.Items.Count - 1
-                    tmp2 = ip_list.Items(i)
-                    tmp3 = tmp2.Split(" "c)
-                    If tmp3(0) = msg_ip Then
+                    row = ip_list.Items(i)
+                    row_fields = row.Split(" "c)
+                    If row_fields(0) = msg_ip Then
                         found = 1
                     End If
                 Next
@@ -270,21 +270,20 @@ Public Class main
     Private Sub ip_list_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ip_list.SelectedIndexChanged
 
         If ip_list.SelectedIndex >= 0 Then
-            tmp2 = ip_list.SelectedItem
+            row = ip_list.SelectedItem
             ' Field positions follow the row built in OnReceive, split on its " | " separators: 0
             ' is the IP, 1 the mask, 2 the axis, 3 the bit rate, 4 the MAC and 5 the DHCP status.
-            tmp3 = tmp2.Split(New String() {" | "}, StringSplitOptions.None)
-            select_text.Text = tmp3(0)
-            ip_text.Text = tmp3(0)
-            mask_text.Text = tmp3(1)
-            axis_text.Text = tmp3(2)
-            baud_text.Text = tmp3(3)
-            tmp2 = tmp3(5)
+            row_fields = row.Split(New String() {" | "}, StringSplitOptions.None)
+            select_text.Text = row_fields(0)
+            ip_text.Text = row_fields(0)
+            mask_text.Text = row_fields(1)
+            axis_text.Text = row_fields(2)
+            baud_text.Text = row_fields(3)
 
 
-            If String.Compare(tmp2, str_not_available) <> 0 Then
+            If String.Compare(row_fields(5), str_not_available) <> 0 Then
                 use_dhcp.Enabled = True
-                If String.Compare(tmp2, str_dhcp_active) <> 0 Then
+                If String.Compare(row_fields(5), str_dhcp_active) <> 0 Then
                     use_dhcp.Checked = False
                 Else
                     use_dhcp.Checked = True
@@ -303,7 +302,7 @@ Public Class main
                 but_update_firmware.Visible = False
             End If
 
-            UpdateLog("Adapter with IP address " + tmp3(0) + " selected")
+            UpdateLog("Adapter with IP address " + row_fields(0) + " selected")
 
             update_button.Enabled = True
             but_update_firmware.Enabled = True
@@ -746,12 +745,12 @@ Public Class main
             If openFileDialog1.ShowDialog() = DialogResult.OK Then
                 bin_file = openFileDialog1.FileName
 
-                tmp2 = ip_list.SelectedItem
-                tmp3 = tmp2.Split(" "c)
+                row = ip_list.SelectedItem
+                row_fields = row.Split(" "c)
 
                 ' Passes the IP and the MAC (token 8 of the row), plus the file's full path, quoted
                 ' for spaces, as the flasher runs with the program folder as its working directory.
-                Arguments = "-i " + tmp3(0) + " -m " + tmp3(8) + " """ + bin_file + """"
+                Arguments = "-i " + row_fields(0) + " -m " + row_fields(8) + " """ + bin_file + """"
 
                 ' Firmware_UPDATE waits for the flasher to exit, so it runs on its own thread to
                 ' keep the form responsive.
